@@ -66,12 +66,7 @@ Namespace My
             End Get
         End Property
 
-        ''' <summary>
-        ''' The names Create__Instance__ and Dispose__Instance__ in this attribute must match the
-        ''' methods below, so rename them together.
-        ''' </summary>
-        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never), _
-         Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
          Friend NotInheritable Class MyWindows
             ''' <summary>
             ''' ThreadStatic gives each thread its own table, so it cannot be initialised inline; it
