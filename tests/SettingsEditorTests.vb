@@ -28,7 +28,7 @@ Public Class SettingsEditorTests
     <Fact>
     Public Sub DownloadGoesThroughTheProxyWithItsCredentials()
         Dim Body As Byte() = Encoding.ASCII.GetBytes("PK update")
-        Dim FilePath As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".zip")
+        Dim FilePath As String = Path.Combine(TempFolder, "SampleApp.zip")
         Dim Seen As New List(Of String)
         Using Proxy As New TestServer("http://*",
             Sub(Context)

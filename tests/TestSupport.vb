@@ -2,13 +2,15 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Gives each test an empty settings key and puts back what the key held before it ran.
+''' Gives each test an empty settings key and a folder of its own, and puts back what the key held
+''' before it ran.
 ''' </summary>
 Public MustInherit Class RegistryTest
     Implements IDisposable
 
     Private Const SettingsKey As String = "Software\Prinovan\Updater"
     Private ReadOnly SavedValues As New List(Of Tuple(Of String, String, Object, RegistryValueKind))
+    Protected ReadOnly TempFolder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
     Private ReadOnly ParentKeyExisted As Boolean = Registry.CurrentUser.OpenSubKey("Software\Prinovan") IsNot Nothing
 
     Protected Sub New()
@@ -30,6 +32,7 @@ Public MustInherit Class RegistryTest
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(TempFolder, True)
         Registry.CurrentUser.DeleteSubKeyTree(If(ParentKeyExisted, SettingsKey, "Software\Prinovan"), False)
         For Each Saved In SavedValues
             Using Key As RegistryKey = Registry.CurrentUser.CreateSubKey(SettingsKey & Saved.Item1)
@@ -41,8 +44,8 @@ Public MustInherit Class RegistryTest
     ''' <summary>
     ''' Writes an update information file and returns its file:// address.
     ''' </summary>
-    Protected Shared Function WriteUpdateInformation(ByVal LatestVersion As String) As String
-        Dim FilePath As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")
+    Protected Function WriteUpdateInformation(ByVal LatestVersion As String) As String
+        Dim FilePath As String = Path.Combine(TempFolder, "SampleApp.xml")
         File.WriteAllText(FilePath, "<UpdateInformation><LatestVersion>" & LatestVersion & "</LatestVersion>" &
             "<DownloadUrl>http://127.0.0.1:8000/SampleApp.zip</DownloadUrl><NewFeatures>" &
             "<NewFeature><Version>1.1.0.0</Version><Details>Export to CSV</Details></NewFeature>" &

@@ -32,14 +32,14 @@ Public Class UpdateManagerTests
 
     <Fact>
     Public Sub CheckOfAnAddressThatServesNothingThrows()
-        Dim Manager As New UpdateManager With {.UpdateUrl = New Uri(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")).AbsoluteUri, .CurrentVersion = New Version(1, 0, 0, 0)}
+        Dim Manager As New UpdateManager With {.UpdateUrl = New Uri(Path.Combine(TempFolder, "Missing.xml")).AbsoluteUri, .CurrentVersion = New Version(1, 0, 0, 0)}
         Assert.ThrowsAny(Of WebException)(Function() Manager.IsUpdateAvailable(True))
     End Sub
 
     <Fact>
     Public Sub DownloadSavesWhatIsServed()
         Dim Body As Byte() = Encoding.ASCII.GetBytes("PK update")
-        Dim FilePath As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".zip")
+        Dim FilePath As String = Path.Combine(TempFolder, "SampleApp.zip")
         Using Server As New TestServer("http://127.0.0.1", Sub(Context) TestServer.Send(Context, Body))
             UpdateManager.DownloadUpdate("http://127.0.0.1:" & Server.Port & "/SampleApp.zip", FilePath)
         End Using
