@@ -90,14 +90,16 @@ Public Class UpdateManager
     Private Shared Function CreateWebClient() As WebClient
 
         Dim Client As New WebClient
+        Dim ProxyServer As String = SettingsEditor.ProxyServer
 
-        If Not String.IsNullOrWhiteSpace(SettingsEditor.ProxyServer) Then
-            Dim Proxy As New WebProxy(SettingsEditor.ProxyServer, SettingsEditor.ProxyPort)
+        If Not String.IsNullOrWhiteSpace(ProxyServer) Then
+            Dim Proxy As New WebProxy(ProxyServer, SettingsEditor.ProxyPort)
             If SettingsEditor.ProxyRequiresAuthentication Then
-                If String.IsNullOrWhiteSpace(SettingsEditor.ProxyUsername) Then
+                Dim ProxyUsername As String = SettingsEditor.ProxyUsername
+                If String.IsNullOrWhiteSpace(ProxyUsername) Then
                     Proxy.UseDefaultCredentials = True
                 Else
-                    Proxy.Credentials = New NetworkCredential(SettingsEditor.ProxyUsername, SettingsEditor.ProxyPassword, SettingsEditor.ProxyDomain)
+                    Proxy.Credentials = New NetworkCredential(ProxyUsername, SettingsEditor.ProxyPassword, SettingsEditor.ProxyDomain)
                 End If
             End If
             Client.Proxy = Proxy
