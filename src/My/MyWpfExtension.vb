@@ -159,10 +159,14 @@ Namespace My
                     If s_WindowBeingCreated Is Nothing Then
                         s_WindowBeingCreated = New Global.System.Collections.Hashtable()
                     End If
-                    ' T is recorded before New T() runs so that such a reentrant read hits the
+                    ' T is recorded while New T() runs so that such a reentrant read hits the
                     ' check above.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 End If
                 Return instance
             End Function
